@@ -220,15 +220,15 @@ Partial Public Class zalvevikNumericUpDown
     ''' </summary>
     Private Sub ButtonUp_MouseLeftButtonDown(sender As Object, e As MouseButtonEventArgs) Handles ButtonUp.PreviewMouseLeftButtonDown
         _ButtonClicked = ButtonUp
+        _FireClick = True
 
         _ButtonDownTimer.IsEnabled = True
     End Sub
     ''' <summary>
-    ''' Stops the repeat and re-arms click stepping for the next press.
+    ''' Stops the repeat.
     ''' </summary>
     Private Sub ButtonUp_MouseLeftButtonUp(sender As Object, e As MouseButtonEventArgs) Handles ButtonUp.PreviewMouseLeftButtonUp
         _ButtonDownTimer.IsEnabled = False
-        _FireClick = True
     End Sub
 #End Region
 
@@ -252,12 +252,12 @@ Partial Public Class zalvevikNumericUpDown
 
     Private Sub ButtonDown_MouseLeftButtonDown(sender As Object, e As MouseButtonEventArgs) Handles ButtonDown.PreviewMouseLeftButtonDown
         _ButtonClicked = ButtonDown
+        _FireClick = True
 
         _ButtonDownTimer.IsEnabled = True
     End Sub
     Private Sub ButtonDown_MouseLeftButtonUp(sender As Object, e As MouseButtonEventArgs) Handles ButtonDown.PreviewMouseLeftButtonUp
         _ButtonDownTimer.IsEnabled = False
-        _FireClick = True
     End Sub
 #End Region
 

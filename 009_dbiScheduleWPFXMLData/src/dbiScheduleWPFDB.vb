@@ -72,6 +72,7 @@ Namespace dbiScheduleWPFDB
             Try
                 _Data.Clear()
                 _Data.ReadXml(_FileName, XmlReadMode.IgnoreSchema)
+                Dim scheduleRow As DataRow = _Data.Tables("Schedule").Rows(0)
                 Dim items As New Dictionary(Of Integer, Dbi.WpfControl.dbiSchedule.dbiListItem)
                 _Schedule.Items.Clear()
                 For Each row As DataRow In _Data.Tables("ListItem").Rows
@@ -84,7 +85,6 @@ Namespace dbiScheduleWPFDB
                     bar.TextAlign = CType(row("TextAlign"), Dbi.WpfControl.dbiSchedule.enumBarTextAlign)
                     items(CInt(row("ListItemID"))).TimeBars.Add(bar)
                 Next
-                Dim scheduleRow As DataRow = _Data.Tables("Schedule").Rows(0)
                 _Schedule.Schedules(0).Start = CDate(scheduleRow("Start"))
                 _Schedule.Schedules(0).End = CDate(scheduleRow("End"))
                 _Schedule.Invalidate()

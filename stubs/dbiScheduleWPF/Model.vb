@@ -91,6 +91,17 @@ Namespace Dbi.WpfControl.dbiSchedule
 
     Public Class dbiScheduleObjectCollection
         Inherits ObservableCollection(Of dbiScheduleObject)
+
+        ''' <summary>The control's default schedule, which the first schedule added replaces.</summary>
+        Friend DefaultSchedule As dbiScheduleObject
+
+        Protected Overrides Sub InsertItem(index As Integer, item As dbiScheduleObject)
+            If Count = 1 AndAlso Me(0) Is DefaultSchedule Then
+                SetItem(0, item)
+            Else
+                MyBase.InsertItem(index, item)
+            End If
+        End Sub
     End Class
 
     Public Class dbiCustomAreaCollection
@@ -130,9 +141,21 @@ Namespace Dbi.WpfControl.dbiSchedule
     End Class
 
     Public Class dbiScheduleObject
+        Private _timeType As enumTimeType?
+
         Public Property Start As Date
         Public Property [End] As Date
+
+        ''' <summary>While never set: Days for a span of more than two days, else Hours.</summary>
         Public Property TimeType As enumTimeType
+            Get
+                Return If(_timeType, If(([End] - Start).TotalDays > 2, enumTimeType.Days, enumTimeType.Hours))
+            End Get
+            Set(value As enumTimeType)
+                _timeType = value
+            End Set
+        End Property
+
         Public Property RulerDivisions As Integer
         Public Property DateFormat As String = "d"
         Public Property TimeFormat As String = "t"

@@ -1,7 +1,8 @@
 ' Stand-in for the third-party schedule control: a plain control written from its callers. It lays
-' out the rows and schedules, draws them as rectangles and text, answers the hit-test queries,
-' turns mouse gestures into edits and events, and keeps the undo and redo history. Appearance
-' settings are only held.
+' out the rows and schedules, draws them as rectangles and text, redraws a few times a second,
+' scrolls the rows and the time axis with the mouse wheel, answers the hit-test queries, turns
+' mouse gestures into edits and events, and keeps the undo and redo history. Appearance settings
+' are only held.
 Imports System.Globalization
 
 Namespace Dbi.WpfControl.dbiSchedule
@@ -32,12 +33,17 @@ Namespace Dbi.WpfControl.dbiSchedule
         Private _dragBar As dbiTimeBarItem
         Private _dragRow As dbiListItem
         Private _linkFrom As dbiTimeBarItem
+        ''' <summary>The rows scrolled off the top by the mouse wheel.</summary>
+        Private _firstRow As Integer
+        ''' <summary>The model raises no change events, so changes made from outside show at the next tick.</summary>
+        Private WithEvents _redrawTimer As New DispatcherTimer With {.Interval = TimeSpan.FromMilliseconds(250), .IsEnabled = True}
 
         Public Sub New()
             Focusable = True
             ClipToBounds = True
             Items = New dbiListItemCollection
-            Schedules = New dbiScheduleObjectCollection From {New dbiScheduleObject With {.Start = Date.Today, .End = Date.Today.AddDays(1)}}
+            Schedules = New dbiScheduleObjectCollection With {.DefaultSchedule = New dbiScheduleObject With {.Start = Date.Today, .End = Date.Today.AddDays(1)}}
+            Schedules.Add(Schedules.DefaultSchedule)
             ListColumns = New dbiColumnItemCollection
             CustomAreas = New dbiCustomAreaCollection
             Links = New dbiLinkItemCollection
@@ -257,11 +263,11 @@ Namespace Dbi.WpfControl.dbiSchedule
 
         Private Function RowIndexAt(point As Point) As Integer
             If point.Y < HeaderHeight Then Return -1
-            Return CInt(Math.Floor((point.Y - HeaderHeight) / RowHeight))
+            Return CInt(Math.Floor((point.Y - HeaderHeight) / RowHeight)) + _firstRow
         End Function
 
         Private Function RowTop(index As Integer) As Double
-            Return HeaderHeight + index * RowHeight
+            Return HeaderHeight + (index - _firstRow) * RowHeight
         End Function
 
         Private Function SpanWidth(schedule As dbiScheduleObject) As Double
@@ -329,11 +335,13 @@ Namespace Dbi.WpfControl.dbiSchedule
             InvalidateVisual()
         End Sub
 
-        Private Sub DrawText(dc As DrawingContext, text As String, x As Double, y As Double)
-            If String.IsNullOrEmpty(text) Then Return
+        ''' <summary>Draws the text and returns its width.</summary>
+        Private Function DrawText(dc As DrawingContext, text As String, x As Double, y As Double) As Double
+            If String.IsNullOrEmpty(text) Then Return 0
             Dim formatted As New FormattedText(text, CultureInfo.CurrentCulture, FlowDirection.LeftToRight, New Typeface(FontFamily, FontStyle, FontWeight, FontStretch), FontSize, Brushes.Black, VisualTreeHelper.GetDpi(Me).PixelsPerDip)
             dc.DrawText(formatted, New Point(x, y))
-        End Sub
+            Return formatted.Width
+        End Function
 
         Protected Overrides Sub OnRender(dc As DrawingContext)
             If Not _firstDrawn Then
@@ -365,7 +373,7 @@ Namespace Dbi.WpfControl.dbiSchedule
                 Next
             Next
             Dim drawn As New Dictionary(Of dbiTimeBarItem, Rect)
-            For i As Integer = 0 To shown.Count - 1
+            For i As Integer = _firstRow To shown.Count - 1
                 Dim row As dbiListItem = shown(i)
                 Watch(row.Items)
                 Watch(row.TimeBars)
@@ -399,7 +407,7 @@ Namespace Dbi.WpfControl.dbiSchedule
                 DrawText(dc, column.Text, left + 2, 2)
                 left += column.Width
             Next
-            For i As Integer = 0 To shown.Count - 1
+            For i As Integer = _firstRow To shown.Count - 1
                 Dim row As dbiListItem = shown(i)
                 Dim indent As Double = 0
                 Dim parent As dbiListItem = row.Parent
@@ -423,9 +431,11 @@ Namespace Dbi.WpfControl.dbiSchedule
         End Sub
 
         ''' <summary>One label per unit of each schedule (per week, month or quarter on the Years
-        ''' scale), each offered to ValuePoint before it is drawn, with RulerDivisions ticks.</summary>
+        ''' scale), each offered to ValuePoint before it is drawn, with RulerDivisions ticks. A label
+        ''' whose text would overlap the text drawn before it keeps its tick but not its text.</summary>
         Private Sub DrawRuler(dc As DrawingContext, pen As Pen)
             Dim left As Double = TimeLeft
+            Dim textRight As Double = Double.NegativeInfinity
             For Each schedule As dbiScheduleObject In Schedules
                 Dim time As Date = schedule.Start
                 While time < schedule.End
@@ -441,7 +451,7 @@ Namespace Dbi.WpfControl.dbiSchedule
                             Dim x As Double = x1 + (x2 - x1) * d / schedule.RulerDivisions
                             dc.DrawLine(pen, New Point(x, HeaderHeight - 5), New Point(x, HeaderHeight))
                         Next
-                        DrawText(dc, label.Text, x1 + 2, 2)
+                        If x1 + 2 >= textRight Then textRight = x1 + 2 + DrawText(dc, label.Text, x1 + 2, 2)
                     End If
                     time = nextTime
                 End While
@@ -486,9 +496,20 @@ Namespace Dbi.WpfControl.dbiSchedule
 
 #Region "Gestures"
 
-        Protected Overrides Sub OnMouseEnter(e As MouseEventArgs)
-            MyBase.OnMouseEnter(e)
-            ' Picks up changes made to bars and cells from outside while the pointer was away.
+        Private Sub RedrawTimer_Tick(sender As Object, e As EventArgs) Handles _redrawTimer.Tick
+            InvalidateVisual()
+        End Sub
+
+        ''' <summary>One step a notch: over the list the rows, elsewhere the time axis by one unit.</summary>
+        Protected Overrides Sub OnMouseWheel(e As MouseWheelEventArgs)
+            MyBase.OnMouseWheel(e)
+            Dim notches As Integer = e.Delta \ 120
+            If ScheduleAreaAt(e.GetPosition(Me)) = enumScheduleArea.List Then
+                _firstRow = Math.Max(0, Math.Min(Rows().Count - 1, _firstRow - notches))
+            Else
+                SchedScrollValue = Math.Max(0, SchedScrollValue - notches)
+            End If
+            e.Handled = True
             InvalidateVisual()
         End Sub
 
@@ -511,23 +532,25 @@ Namespace Dbi.WpfControl.dbiSchedule
             If note IsNot Nothing Then RaiseEvent NoteClick(Me, New NoteClickEventArgs With {.ScheduleNote = note, .ListItem = row, .Button = e.ChangedButton, .MouseEvent = e})
             If e.ChangedButton <> MouseButton.Left OrElse e.ClickCount > 1 Then Return
 
-            Select Case EditMode
+            ' None is no special mode: it acts as Normal.
+            Dim mode As enumEditMode = If(EditMode = enumEditMode.None, enumEditMode.Normal, EditMode)
+            Select Case mode
                 Case enumEditMode.Normal, enumEditMode.EditTimebarSize, enumEditMode.MoveTimebars
                     If area <> enumScheduleArea.ScheduleGrid Then Exit Select
                     If bar IsNot Nothing Then
-                        If EditMode = enumEditMode.Normal Then
+                        If mode = enumEditMode.Normal Then
                             _selected.Clear()
                             _selected.Add(bar)
                         End If
                         If bar.Locked Then Exit Select
-                        If EditMode <> enumEditMode.MoveTimebars AndAlso p.X >= XOf(bar.End) - 4 Then
+                        If mode <> enumEditMode.MoveTimebars AndAlso p.X >= XOf(bar.End) - 4 Then
                             _gesture = Gesture.Size
-                        ElseIf EditMode <> enumEditMode.EditTimebarSize Then
+                        ElseIf mode <> enumEditMode.EditTimebarSize Then
                             _gesture = Gesture.Move
                         End If
                         _dragBar = bar
                         _dragRow = row
-                    ElseIf EditMode = enumEditMode.Normal Then
+                    ElseIf mode = enumEditMode.Normal Then
                         _selected.Clear()
                         If row Is Nothing OrElse Not (row.ReadOnly OrElse row.Header) Then _gesture = Gesture.Insert
                     End If
@@ -598,10 +621,10 @@ Namespace Dbi.WpfControl.dbiSchedule
             InvalidateVisual()
         End Sub
 
-        ''' <summary>Delete removes the selected bars, in any mode but None.</summary>
+        ''' <summary>Delete removes the selected bars, in any mode.</summary>
         Protected Overrides Sub OnKeyDown(e As KeyEventArgs)
             MyBase.OnKeyDown(e)
-            If e.Key <> Key.Delete OrElse EditMode = enumEditMode.None Then Return
+            If e.Key <> Key.Delete Then Return
             Dim removed As New List(Of dbiHistoryItem)
             For Each bar As dbiTimeBarItem In _selected
                 Dim row As dbiListItem = RowOf(bar)
