@@ -14,12 +14,15 @@ Public Class MainPageViewModel
 
     ''' <summary>
     ''' The call order matters because LoadCustomAreas walks Schedules, so it must run after
-    ''' LoadScheduleObjects or no blocked hours are created. ScheduleItems is replaced with a fresh
-    ''' collection, but the other collections keep the default instance from their registration
-    ''' metadata and are filled in place.
+    ''' LoadScheduleObjects or no blocked hours are created. Every collection is replaced with a
+    ''' fresh one, so no two view models fill the default instance from the registration metadata.
     ''' </summary>
     Sub New()
         ScheduleItems = New dbiListItemCollection()
+        Schedules = New dbiScheduleObjectCollection()
+        ListColumns = New dbiColumnItemCollection()
+        CustomAreas = New dbiCustomAreaCollection()
+        Links = New dbiLinkItemCollection()
 
         ' Creates the Description and Hours Committed columns first, so index 1 refers to Hours
         ' Committed when the resource cells are written.
@@ -45,7 +48,7 @@ Public Class MainPageViewModel
     ''' only when the property is given a new value, not when items are added to or removed from the
     ''' collection it holds.
     ''' </summary>
-    Public Property ScheduleItemsProperty As DependencyProperty = _
+    Public Shared ReadOnly ScheduleItemsProperty As DependencyProperty = _
         DependencyProperty.Register("ScheduleItems",
                                     GetType(dbiListItemCollection),
                                     GetType(MainPageViewModel),
@@ -60,7 +63,7 @@ Public Class MainPageViewModel
         End Set
 
     End Property
-    Public Property SchedulesProperty = _
+    Public Shared ReadOnly SchedulesProperty = _
         DependencyProperty.Register("Schedules",
                                     GetType(dbiScheduleObjectCollection),
                                     GetType(MainPageViewModel),
@@ -75,7 +78,7 @@ Public Class MainPageViewModel
         End Set
 
     End Property
-    Public Property ListColumnsProperty = _
+    Public Shared ReadOnly ListColumnsProperty = _
         DependencyProperty.Register("ListColumns",
                                     GetType(dbiColumnItemCollection),
                                     GetType(MainPageViewModel),
@@ -90,7 +93,7 @@ Public Class MainPageViewModel
         End Set
 
     End Property
-    Public Property CustomAreasProperty = _
+    Public Shared ReadOnly CustomAreasProperty = _
         DependencyProperty.Register("CustomAreas",
                                     GetType(dbiCustomAreaCollection),
                                     GetType(MainPageViewModel),
@@ -105,7 +108,7 @@ Public Class MainPageViewModel
         End Set
 
     End Property
-    Public Property LinksProperty = _
+    Public Shared ReadOnly LinksProperty = _
         DependencyProperty.Register("Links",
                                     GetType(dbiLinkItemCollection),
                                     GetType(MainPageViewModel),
@@ -125,7 +128,7 @@ Public Class MainPageViewModel
         End Set
 
     End Property
-    Public Property SelectedScheduleProperty = _
+    Public Shared ReadOnly SelectedScheduleProperty = _
         DependencyProperty.Register("SelectedSchedule",
                                     GetType(Integer),
                                     GetType(MainPageViewModel),
@@ -144,7 +147,7 @@ Public Class MainPageViewModel
         End Set
 
     End Property
-    Public Property ComboDOWSelectedIndexProperty = _
+    Public Shared ReadOnly ComboDOWSelectedIndexProperty = _
         DependencyProperty.Register("ComboDOWSelectedIndex",
                                     GetType(Integer),
                                     GetType(MainPageViewModel),
@@ -189,39 +192,39 @@ Public Class MainPageViewModel
     End Sub
 
     ' Force update after PropertyChanged thrown.
-    Private Sub SchedulePropertyChanged(d As DependencyObject, e As DependencyPropertyChangedEventArgs)
+    Private Shared Sub SchedulePropertyChanged(d As DependencyObject, e As DependencyPropertyChangedEventArgs)
 
         ' The sender is always this view model type, because every registration above names
         ' MainPageViewModel as the owner and this method as the callback.
         Dim sched As MainPageViewModel = CType(d, MainPageViewModel)
 
-        ' Each test compares against the instance's own registered property, then raises the
+        ' Each test compares against the property registered once for the type, then raises the
         ' property's public name, so a new dependency property needs a matching test here.
-        If (e.Property Is sched.ScheduleItemsProperty) Then
+        If (e.Property Is ScheduleItemsProperty) Then
             sched.NotifyPropertyChanged("ScheduleItems")
         End If
 
-        If (e.Property Is sched.SchedulesProperty) Then
+        If (e.Property Is SchedulesProperty) Then
             sched.NotifyPropertyChanged("Schedules")
         End If
 
-        If (e.Property Is sched.ListColumnsProperty) Then
+        If (e.Property Is ListColumnsProperty) Then
             sched.NotifyPropertyChanged("ListColumns")
         End If
 
-        If (e.Property Is sched.CustomAreasProperty) Then
+        If (e.Property Is CustomAreasProperty) Then
             sched.NotifyPropertyChanged("CustomAreas")
         End If
 
-        If (e.Property Is sched.LinksProperty) Then
+        If (e.Property Is LinksProperty) Then
             sched.NotifyPropertyChanged("Links")
         End If
 
-        If (e.Property Is sched.SelectedScheduleProperty) Then
+        If (e.Property Is SelectedScheduleProperty) Then
             sched.NotifyPropertyChanged("SelectedSchedule")
         End If
 
-        If (e.Property Is sched.ComboDOWSelectedIndexProperty) Then
+        If (e.Property Is ComboDOWSelectedIndexProperty) Then
             sched.NotifyPropertyChanged("ComboDOWSelectedIndex")
         End If
 

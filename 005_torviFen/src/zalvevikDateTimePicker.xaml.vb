@@ -65,8 +65,8 @@ Public Class zalvevikDateTimePicker
 
     ''' <summary>
     ''' A change made through SetValue or a binding skips these CLR setters and reaches only
-    ''' ControlPropertyChanged, so it raises PropertyChanged but neither updates the backing fields
-    ''' nor rebuilds the time list.
+    ''' ControlPropertyChanged, which after Loaded hands it on to the setter; a new DateTimeValue
+    ''' is read again as Loaded reads it, so the date picker and the time list follow.
     ''' </summary>
     Public Property DateTimeValue() As Date
         Get
@@ -91,6 +91,7 @@ Public Class zalvevikDateTimePicker
         Set(ByVal value As Integer)
             If Me._DayTimeStartMinutes <> value Then
                 Me._DayTimeStartMinutes = value
+                SetValue(DayTimeStartMinutesProperty, value)
                 Call buildTimePicker()
             End If
         End Set
@@ -103,6 +104,7 @@ Public Class zalvevikDateTimePicker
         Set(ByVal value As Integer)
             If Me._DayTimeEndMinutes <> value Then
                 Me._DayTimeEndMinutes = value
+                SetValue(DayTimeEndMinutesProperty, value)
                 Call buildTimePicker()
             End If
         End Set
@@ -115,6 +117,7 @@ Public Class zalvevikDateTimePicker
         Set(ByVal value As Integer)
             If Me._TimeIncrement <> value Then
                 Me._TimeIncrement = value
+                SetValue(TimeIncrementProperty, value)
                 Call buildTimePicker()
             End If
         End Set
@@ -161,6 +164,17 @@ Public Class zalvevikDateTimePicker
     ''' </summary>
     Private Shared Sub ControlPropertyChanged(ByVal d As DependencyObject, ByVal e As DependencyPropertyChangedEventArgs)
         Dim _DateTimePicker As zalvevikDateTimePicker = d
+
+        ' After Loaded, a change from outside the setters goes on to them, and a new DateTimeValue to
+        ' Loaded's reading; a change the setters made finds its backing field equal and stops here.
+        If _DateTimePicker.IsLoaded Then
+            If e.Property Is DateTimeValueProperty AndAlso e.NewValue <> _DateTimePicker._DateTimeValue Then _DateTimePicker.ucDateTimePicker_Loaded(d, Nothing)
+            If e.Property Is DayTimeStartMinutesProperty Then _DateTimePicker.DayTimeStartMinutes = e.NewValue
+            If e.Property Is DayTimeEndMinutesProperty Then _DateTimePicker.DayTimeEndMinutes = e.NewValue
+            If e.Property Is TimeIncrementProperty Then _DateTimePicker.TimeIncrement = e.NewValue
+            If e.Property Is DateMinimumProperty Then _DateTimePicker.DateMinimum = e.NewValue
+            If e.Property Is DateMaximumProperty Then _DateTimePicker.DateMaximum = e.NewValue
+        End If
 
         If e.Property Is DateTimeValueProperty Then _DateTimePicker.NotifyPropertyChanged("DateTimeValue")
         If e.Property Is DayTimeStartMinutesProperty Then _DateTimePicker.NotifyPropertyChanged("DayTimeStartMinutes")
@@ -244,7 +258,7 @@ Public Class zalvevikDateTimePicker
     End Sub
 
     Private Sub DatePickerDate_SelectedDateChanged(sender As System.Object, e As System.Windows.Controls.SelectionChangedEventArgs) Handles DatePickerDate.SelectedDateChanged
-        Me._SelectedDate = Me.DatePickerDate.SelectedDate
+        Me._SelectedDate = Me.DatePickerDate.SelectedDate.GetValueOrDefault(Me._SelectedDate)
         If Me._InDesignMode = False Then Me.setDateTimeValue()
     End Sub
 

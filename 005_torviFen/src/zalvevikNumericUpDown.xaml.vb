@@ -41,8 +41,8 @@ Partial Public Class zalvevikNumericUpDown
     ''' </summary>
     Private _ButtonClicked As Button = Nothing
     ''' <summary>
-    ''' Cleared by every timer tick while a button is held and set back to True on release; the
-    ''' Click handlers step only while it is True.
+    ''' Cleared by every timer tick while a button is held and set back to True on the next press;
+    ''' the Click handlers step only while it is True.
     ''' </summary>
     Private _FireClick As Boolean = True
 #End Region
@@ -69,6 +69,9 @@ Partial Public Class zalvevikNumericUpDown
     Private Shared Sub ControlPropertyChanged(d As DependencyObject, e As DependencyPropertyChangedEventArgs)
         Dim vControl As zalvevikNumericUpDown = d
         If e.Property Is ValueProperty Then
+            ' A value set through SetValue or a binding goes through the setter too; when the
+            ' setter made the change itself, its equality check stops this call.
+            vControl.Value = e.NewValue
             vControl.NotifyPropertyChanged("Value")
         End If
 

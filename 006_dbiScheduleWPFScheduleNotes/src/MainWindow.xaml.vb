@@ -238,14 +238,13 @@ Partial Public Class MainWindow
 
                 Dim myNotes As List(Of dbiScheduleNote) = dbiScheduleWPF1.NotesAt(e.GetPosition(dbiScheduleWPF1))
                 Me.TextBox1.Text = Me.DateTimeUnderMouse.ToString
-                ' A note takes precedence: Edit and Delete show and New hides. With no note and no
-                ' time bar, only New can show, and only over a row. Over a time bar without a
-                ' note, the entries keep their previous state.
+                ' A note takes precedence: Edit and Delete show and New hides. With no note, on a
+                ' time bar or not, only New can show, and only over a row.
                 If myNotes.Count > 0 Then
                     editNoteMenuItem.Visibility = System.Windows.Visibility.Visible
                     deleteNoteMenuItem.Visibility = System.Windows.Visibility.Visible
                     newNoteMenuItem.Visibility = System.Windows.Visibility.Collapsed
-                ElseIf myTimeBarItems.Count < 1 Then
+                Else
                     editNoteMenuItem.Visibility = System.Windows.Visibility.Collapsed
                     deleteNoteMenuItem.Visibility = System.Windows.Visibility.Collapsed
                     If ItemUnderMouse IsNot Nothing Then
