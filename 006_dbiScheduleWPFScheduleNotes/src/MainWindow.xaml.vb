@@ -230,7 +230,6 @@ Partial Public Class MainWindow
             dbiScheduleWPF1.ContextMenu = scheduleContextMenu
             If contextMenuOpen = False Then
                 Me.ItemUnderMouse = dbiScheduleWPF1.ListItemAt(e.GetPosition(dbiScheduleWPF1))
-                Dim myTimeBarItems As List(Of dbiTimeBarItem) = dbiScheduleWPF1.TimeBarsAt(e.GetPosition(dbiScheduleWPF1))
                 ' DateTimeAt takes an X offset along the timeline, so the list width and splitter
                 ' are subtracted first. For example, pointer X 300 with ListWidth 60 gives 240
                 ' minus the splitter width. CType to Int32 rounds to the nearest whole number.
