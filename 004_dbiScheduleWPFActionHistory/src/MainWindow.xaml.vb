@@ -112,48 +112,42 @@ Partial Public Class MainWindow
     ''' The Nothing check skips the assignment if Checked fires while the control field is not yet
     ''' set, as can happen during loading for the button checked in markup.
     ''' </summary>
-    Private Sub radioButton1_Checked(ByVal sender As Object, ByVal e As RoutedEventArgs)
+    Private Sub optNone_Checked(ByVal sender As Object, ByVal e As RoutedEventArgs)
         ' Set dbiScheduleWPF1 as enumEditMode.None
         If dbiScheduleWPF1 Is Nothing = False Then
             dbiScheduleWPF1.EditMode = Dbi.WpfControl.dbiSchedule.enumEditMode.None
         End If
     End Sub
 
-    ''' <summary>
-    ''' Wired in markup to radioButton3, labelled "Create links", despite this handler's name.
-    ''' </summary>
-    Private Sub radioButton2_Checked(ByVal sender As Object, ByVal e As RoutedEventArgs)
+    Private Sub optCreateLinks_Checked(ByVal sender As Object, ByVal e As RoutedEventArgs)
         ' set dbiScheduleWPF1 as enumEditMode.EditLinkActive
         If dbiScheduleWPF1 Is Nothing = False Then
             dbiScheduleWPF1.EditMode = Dbi.WpfControl.dbiSchedule.enumEditMode.EditLinkActive
         End If
     End Sub
 
-    ''' <summary>
-    ''' Wired in markup to radioButton2, labelled "Delete links".
-    ''' </summary>
-    Private Sub radioButton3_Checked(ByVal sender As Object, ByVal e As RoutedEventArgs)
+    Private Sub optDeleteLinks_Checked(ByVal sender As Object, ByVal e As RoutedEventArgs)
         ' set dbiScheduleWPF1 as enumEditMode.EditLinkDeactive
         If dbiScheduleWPF1 Is Nothing = False Then
             dbiScheduleWPF1.EditMode = Dbi.WpfControl.dbiSchedule.enumEditMode.EditLinkDeActive
         End If
     End Sub
 
-    Private Sub radioButton4_Checked(ByVal sender As Object, ByVal e As RoutedEventArgs)
+    Private Sub optMoveListItems_Checked(ByVal sender As Object, ByVal e As RoutedEventArgs)
         ' Set dbiScheduleWPF1 as enumEditMode.MoveListItems
         If dbiScheduleWPF1 Is Nothing = False Then
             dbiScheduleWPF1.EditMode = Dbi.WpfControl.dbiSchedule.enumEditMode.MoveListItems
         End If
     End Sub
 
-    Private Sub radioButton5_Checked(ByVal sender As Object, ByVal e As RoutedEventArgs)
+    Private Sub optSizeTimeBars_Checked(ByVal sender As Object, ByVal e As RoutedEventArgs)
         ' Set dbiScheduleWPF1 as enumEditMode.EditTimebarSize
         If dbiScheduleWPF1 Is Nothing = False Then
             dbiScheduleWPF1.EditMode = Dbi.WpfControl.dbiSchedule.enumEditMode.EditTimebarSize
         End If
     End Sub
 
-    Private Sub radioButton6_Checked(ByVal sender As Object, ByVal e As RoutedEventArgs)
+    Private Sub optMoveTimeBars_Checked(ByVal sender As Object, ByVal e As RoutedEventArgs)
         ' Set dbiScheduleWPF1 as enumEditMode.MoveTimebars
         If dbiScheduleWPF1 Is Nothing = False Then
             dbiScheduleWPF1.EditMode = Dbi.WpfControl.dbiSchedule.enumEditMode.MoveTimebars
