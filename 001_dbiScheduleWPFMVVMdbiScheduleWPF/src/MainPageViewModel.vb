@@ -454,35 +454,35 @@ Public Class MainPageViewModel
     Private Sub LoadScheduleItems()
         'add data to resources
 
-        Dim parentResource As New dbiListItem("Resource 1") ' Add a resource
-        Dim rCell As New dbiListCell("0.00")
-        parentResource.Cells.Add(rCell)
-        parentResource.ReadOnly = True
-        ' ExpandAll runs before the children are added. Later additions through AddSubResource
-        ' call Expand explicitly.
-        parentResource.ExpandAll()
-
-        Dim subr As New dbiListItem("Sub-Resource 1-1") ' Add a sub-resource
-        Dim subr2 As New dbiListItem("Sub-Resource 1-2") ' Add another sub-resource
-        Dim subr3 As New dbiListItem("Sub-Resource 1-3") ' Add another sub-resource
-        parentResource.Items.Add(subr) ' Add the sub-resource to the resource
-        parentResource.Items.Add(subr2) ' Add another sub-resource to the resource
-        parentResource.Items.Add(subr3) ' Add another sub-resource to the resource
-        ScheduleItems.Add(parentResource) ' Add the resource to the schedule
-
-        Dim parentResource1 As New dbiListItem("Resource 2") ' Add a resource
+        Dim parentResource1 As New dbiListItem("Resource 1") ' Add a resource
         Dim rCell1 As New dbiListCell("0.00")
         parentResource1.Cells.Add(rCell1)
         parentResource1.ReadOnly = True
+        ' ExpandAll runs before the children are added. Later additions through AddSubResource
+        ' call Expand explicitly.
         parentResource1.ExpandAll()
 
-        Dim subr1 As New dbiListItem("Sub-Resource 2-1") ' Add a sub-resource
-        Dim subr12 As New dbiListItem("Sub-Resource 2-2") ' Add another sub-resource
-        Dim subr13 As New dbiListItem("Sub-Resource 2-3") ' Add another sub-resource
-        parentResource1.Items.Add(subr1) ' Add the sub-resource to the resource
+        Dim subr11 As New dbiListItem("Sub-Resource 1-1") ' Add a sub-resource
+        Dim subr12 As New dbiListItem("Sub-Resource 1-2") ' Add another sub-resource
+        Dim subr13 As New dbiListItem("Sub-Resource 1-3") ' Add another sub-resource
+        parentResource1.Items.Add(subr11) ' Add the sub-resource to the resource
         parentResource1.Items.Add(subr12) ' Add another sub-resource to the resource
         parentResource1.Items.Add(subr13) ' Add another sub-resource to the resource
         ScheduleItems.Add(parentResource1) ' Add the resource to the schedule
+
+        Dim parentResource2 As New dbiListItem("Resource 2") ' Add a resource
+        Dim rCell2 As New dbiListCell("0.00")
+        parentResource2.Cells.Add(rCell2)
+        parentResource2.ReadOnly = True
+        parentResource2.ExpandAll()
+
+        Dim subr21 As New dbiListItem("Sub-Resource 2-1") ' Add a sub-resource
+        Dim subr22 As New dbiListItem("Sub-Resource 2-2") ' Add another sub-resource
+        Dim subr23 As New dbiListItem("Sub-Resource 2-3") ' Add another sub-resource
+        parentResource2.Items.Add(subr21) ' Add the sub-resource to the resource
+        parentResource2.Items.Add(subr22) ' Add another sub-resource to the resource
+        parentResource2.Items.Add(subr23) ' Add another sub-resource to the resource
+        ScheduleItems.Add(parentResource2) ' Add the resource to the schedule
 
         Dim parentResource3 As New dbiListItem("Resource 3") ' Add a resource
         Dim rCell3 As New dbiListCell("0.00")
@@ -490,12 +490,12 @@ Public Class MainPageViewModel
         parentResource3.ReadOnly = True
         parentResource3.ExpandAll()
 
-        Dim subr32 As New dbiListItem("Sub-Resource 3-1") ' Add a sub-resource
-        Dim subr3w2 As New dbiListItem("Sub-Resource 3-2") ' Add another sub-resource
-        Dim subr3s3 As New dbiListItem("Sub-Resource 3-3") ' Add another sub-resource
-        parentResource3.Items.Add(subr32) ' Add the sub-resource to the resource
-        parentResource3.Items.Add(subr3w2) ' Add another sub-resource to the resource
-        parentResource3.Items.Add(subr3s3) ' Add another sub-resource to the resource
+        Dim subr31 As New dbiListItem("Sub-Resource 3-1") ' Add a sub-resource
+        Dim subr32 As New dbiListItem("Sub-Resource 3-2") ' Add another sub-resource
+        Dim subr33 As New dbiListItem("Sub-Resource 3-3") ' Add another sub-resource
+        parentResource3.Items.Add(subr31) ' Add the sub-resource to the resource
+        parentResource3.Items.Add(subr32) ' Add another sub-resource to the resource
+        parentResource3.Items.Add(subr33) ' Add another sub-resource to the resource
         ScheduleItems.Add(parentResource3) ' Add the resource to the schedule
 
         Dim parentResource4 As New dbiListItem("Resource 4") ' Add a resource
@@ -504,12 +504,12 @@ Public Class MainPageViewModel
         parentResource4.ReadOnly = True
         parentResource4.ExpandAll()
 
-        Dim subr4d32 As New dbiListItem("Sub-Resource 4-1") ' Add a sub-resource
-        Dim subr4d3d2 As New dbiListItem("Sub-Resource 4-2") ' Add another sub-resource
-        Dim subr4d3s3 As New dbiListItem("Sub-Resource 4-3") ' Add another sub-resource
-        parentResource4.Items.Add(subr4d32) ' Add the sub-resource to the resource
-        parentResource4.Items.Add(subr4d3d2) ' Add another sub-resource to the resource
-        parentResource4.Items.Add(subr4d3s3) ' Add another sub-resource to the resource
+        Dim subr41 As New dbiListItem("Sub-Resource 4-1") ' Add a sub-resource
+        Dim subr42 As New dbiListItem("Sub-Resource 4-2") ' Add another sub-resource
+        Dim subr43 As New dbiListItem("Sub-Resource 4-3") ' Add another sub-resource
+        parentResource4.Items.Add(subr41) ' Add the sub-resource to the resource
+        parentResource4.Items.Add(subr42) ' Add another sub-resource to the resource
+        parentResource4.Items.Add(subr43) ' Add another sub-resource to the resource
         ScheduleItems.Add(parentResource4) ' Add the resource to the schedule
 
         Dim parentResource5 As New dbiListItem("Resource 5") ' Add a resource
@@ -518,12 +518,12 @@ Public Class MainPageViewModel
         parentResource5.ReadOnly = True
         parentResource5.ExpandAll()
 
-        Dim subr5d32 As New dbiListItem("Sub-Resource 5-1") ' Add a sub-resource
-        Dim subr5d3d2 As New dbiListItem("Sub-Resource 5-2") ' Add another sub-resource
-        Dim subr5d3s3 As New dbiListItem("Sub-Resource 5-3") ' Add another sub-resource
-        parentResource5.Items.Add(subr5d32) ' Add the sub-resource to the resource
-        parentResource5.Items.Add(subr5d3d2) ' Add another sub-resource to the resource
-        parentResource5.Items.Add(subr5d3s3) ' Add another sub-resource to the resource
+        Dim subr51 As New dbiListItem("Sub-Resource 5-1") ' Add a sub-resource
+        Dim subr52 As New dbiListItem("Sub-Resource 5-2") ' Add another sub-resource
+        Dim subr53 As New dbiListItem("Sub-Resource 5-3") ' Add another sub-resource
+        parentResource5.Items.Add(subr51) ' Add the sub-resource to the resource
+        parentResource5.Items.Add(subr52) ' Add another sub-resource to the resource
+        parentResource5.Items.Add(subr53) ' Add another sub-resource to the resource
         ScheduleItems.Add(parentResource5) ' Add the resource to the schedule
 
     End Sub
