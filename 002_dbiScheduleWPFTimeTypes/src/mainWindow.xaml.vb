@@ -12,16 +12,16 @@ Partial Public Class MainWindow
         Dim sFirstDate As DateTime = New Date(Date.Now.Year, Date.Now.Month, Date.Now.Day, 0, 0, 0)
 
         ''add a new schedule item
-        Dim dbiScheudle As New dbiScheduleObject
+        Dim dbiSchedule As New dbiScheduleObject
 
-        dbiScheudle.Start = sFirstDate
+        dbiSchedule.Start = sFirstDate
         ' The end is 50 whole days after the start, so a bar starting at midnight also ends at
         ' midnight, 50 days later.
-        dbiScheudle.[End] = sFirstDate.AddDays(50)
+        dbiSchedule.[End] = sFirstDate.AddDays(50)
 
         ' The bar must be added before the IsChecked assignments below, because the handlers they
         ' fire all read Schedules(0).
-        Me.dbiScheduleWPF1.Schedules.Add(dbiScheudle)
+        Me.dbiScheduleWPF1.Schedules.Add(dbiSchedule)
 
         ''add further properties
         dbiScheduleWPF1.HeaderHeight = 60 ''need headerheight in addition

@@ -311,7 +311,7 @@ Partial Public Class MainWindow
         End If
     End Sub
 
-    Private Sub radEnEnd_Checked(sender As Object, e As RoutedEventArgs)
+    Private Sub radEndEnd_Checked(sender As Object, e As RoutedEventArgs)
         If dbiScheduleWPF2 IsNot Nothing Then
             If dbiScheduleWPF2.Links.Count > 0 Then
                 dbiScheduleWPF2.Links(0).LinkDirection = dbiLinkItem.enumLinkDirection.EndToEnd

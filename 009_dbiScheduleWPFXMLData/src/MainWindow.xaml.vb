@@ -27,7 +27,7 @@ Partial Public Class MainWindow
     ''' The load button is enabled only if a save has succeeded in this run or in an earlier one, as
     ''' recorded in the persisted DBSaved setting.
     ''' </summary>
-    Private Sub MainPage_Loaded(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles MyBase.Loaded
+    Private Sub MainWindow_Loaded(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles MyBase.Loaded
         ' Insert code required on page loading
         ButtonLoadFromXMLDB.IsEnabled = My.Settings.Item("DBSaved")
     End Sub
@@ -119,7 +119,7 @@ Partial Public Class MainWindow
 
     End Sub
 
-    Private Sub MainPage_Unloaded(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles MyBase.Unloaded
+    Private Sub MainWindow_Unloaded(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles MyBase.Unloaded
         'no real need to save settings since handled by xaml app, but this is the "correct"
         'place to place a save since xmlapplication file is tracking with settings structures 
         My.Settings.Save()

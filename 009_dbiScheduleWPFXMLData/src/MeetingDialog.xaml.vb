@@ -29,7 +29,7 @@ Partial Public Class MeetingDialog
         DialogResult = False
     End Sub
 
-    Private Sub TextBox1_Loaded(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles TextBoxMeetingSubject.Loaded
+    Private Sub TextBoxMeetingSubject_Loaded(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles TextBoxMeetingSubject.Loaded
         Dim TimeBar As dbiTimeBarItem = DirectCast(DataContext, dbiTimeBarItem)
         ' This runs on Loaded, after the binding has filled the text box, so the value captured is
         ' the bar's original text.
