@@ -346,8 +346,7 @@ Public Class MainPageViewModel
                     Dim note As New dbiScheduleNote()
                     ' Six hours after the 8:00 start gives 14:00 on each day. Rebuilding from
                     ' Ticks keeps that clock time, but the result has DateTimeKind.Unspecified.
-                    Dim SODT As DateTime = New DateTime(obj.Start.AddHours(6).Ticks)
-                    note.NoteTime = SODT
+                    note.NoteTime = New DateTime(obj.Start.AddHours(6).Ticks)
                     ' DayOfWeek.ToString gives the English day name, so Monday's note reads "New
                     ' Note Monday".
                     note.Text = "New Note " & obj.Start.DayOfWeek.ToString()
@@ -384,8 +383,7 @@ Public Class MainPageViewModel
     Public Sub AddGuideline(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
         For Each Obj As Dbi.WpfControl.dbiSchedule.dbiScheduleObject In Me.Schedules
             Dim gl As New Dbi.WpfControl.dbiSchedule.dbiGuideLine()
-            Dim glTime As DateTime = New DateTime(Obj.Start.AddHours(6).Ticks)
-            gl.LineTime = glTime
+            gl.LineTime = New DateTime(Obj.Start.AddHours(6).Ticks)
             Obj.GuideLines.Add(gl)
         Next
     End Sub
@@ -581,8 +579,7 @@ Public Class MainPageViewModel
                 If Date.Compare(tb.Start.Date, dateOfScheduleObject) = 0 Then
                     ' Uses the difference in ticks between End and Start, so a 9:00 to 10:30 bar
                     ' counts 90 minutes.
-                    Dim TimeSpan As TimeSpan = New TimeSpan(tb.End.Ticks - tb.Start.Ticks)
-                    TotalTimeOfTimeBarsInMin += TimeSpan.TotalMinutes
+                    TotalTimeOfTimeBarsInMin += New TimeSpan(tb.End.Ticks - tb.Start.Ticks).TotalMinutes
                 End If
 
             Next

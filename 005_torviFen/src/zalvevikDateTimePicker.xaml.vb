@@ -276,11 +276,9 @@ Public Class zalvevikDateTimePicker
         If Me._InDesignMode = False Then
             ' The date part of the selection is combined with the selected minutes. For example, a
             ' selected date at midnight plus 870 gives 14:30 on that date.
-            Dim tmpDate As Date = New Date(Me._SelectedDate.Ticks)
-            Dim tmpTime As Integer = Me._SelectedTime
             ' This assigns through the property setter, so an unchanged result raises no
             ' DateTimeValueChanged event.
-            Me.DateTimeValue = tmpDate.Date.AddMinutes(tmpTime)
+            Me.DateTimeValue = New Date(Me._SelectedDate.Ticks).Date.AddMinutes(Me._SelectedTime)
         End If
 
     End Sub

@@ -38,7 +38,7 @@ Partial Public Class MainWindow
     ''' </summary>
     Private Sub Calendar1_SelectedDatesChanged(ByVal sender As System.Object, ByVal e As System.Windows.Controls.SelectionChangedEventArgs) Handles Calendar1.SelectedDatesChanged
         If Calendar1.SelectedDates.Count > 1 Then
-            setScheduleObject(CDate(Calendar1.SelectedDates.Item(1)))
+            setScheduleObject(Calendar1.SelectedDates.Item(1))
         Else
             setScheduleObject(CDate(Calendar1.SelectedDate))
         End If
@@ -46,8 +46,6 @@ Partial Public Class MainWindow
 
     Private Sub ButtonSave2XMLDB_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles ButtonSave2XMLDB.Click
         Dim myException As Exception = Nothing
-
-        Dim localFilename As String = "Meetings" + CStr(Now.ToString("MMMddyyyy")) + "-" + CStr(Now.Hour.ToString()) + CStr(Now.Minute.ToString())
 
         ' SaveAll2XMLDB returns an Exception instead of throwing one, so Nothing means the save
         ' succeeded.
@@ -130,8 +128,7 @@ Partial Public Class MainWindow
     ''' </summary>
     Private Sub setScheduleObject(ByVal scheduleDisplayDate As Date)
 
-        Dim scheduleDate As Date = New Date()
-        scheduleDate = scheduleDisplayDate
+        Dim scheduleDate As Date = scheduleDisplayDate
 
         ' Set schedule dummy timeframe for demonstration purposes
         scheduleDate = scheduleDate.AddHours(7)
