@@ -56,7 +56,7 @@ Partial Public Class zalvevikNumericUpDown
     ''' The default maximum equals Integer.MaxValue, so out of the box only the minimum of 0 limits
     ''' the value.
     ''' </summary>
-    Public Shared MaximumValueProperty = DependencyProperty.Register("MaximumValue", GetType(Integer), GetType(zalvevikNumericUpDown), New PropertyMetadata(2147483647, AddressOf ControlPropertyChanged))
+    Public Shared MaximumValueProperty = DependencyProperty.Register("MaximumValue", GetType(Integer), GetType(zalvevikNumericUpDown), New PropertyMetadata(Integer.MaxValue, AddressOf ControlPropertyChanged))
     Public Shared TimerIntervalProperty = DependencyProperty.Register("TimerInterval", GetType(Integer), GetType(zalvevikNumericUpDown), New PropertyMetadata(300, AddressOf ControlPropertyChanged))
 
     Public Delegate Sub ValueChangedEventEventHandler(sender As Object, e As EventArgs)

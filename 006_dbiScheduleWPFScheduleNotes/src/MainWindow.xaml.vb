@@ -104,61 +104,60 @@ Partial Public Class MainWindow
 
         ' With dtStart at 9:00, this bar runs from 10:00 to 13:00.
         tb = New dbiTimeBarItem(dtStart.AddHours(1), dtStart.AddHours(4))
-        ' Chr(13) & Chr(10) is a carriage return plus line feed, which splits the bar text onto
-        ' two lines.
-        tb.Text = "C. Donaldson" & Chr(13) & Chr(10) & "Weekly Account Management Meeting"
+        ' vbCrLf, a carriage return plus line feed, splits the bar text onto two lines.
+        tb.Text = "C. Donaldson" & vbCrLf & "Weekly Account Management Meeting"
         Me.dbiScheduleWPF1.Items(0).Items(0).TimeBars.Add(tb)
 
         tb = New dbiTimeBarItem(dtStart.AddHours(1), dtStart.AddHours(2).AddMinutes(30))
-        tb.Text = "K. McDonalds" & Chr(13) & Chr(10) & "Weekly Management Meeting"
+        tb.Text = "K. McDonalds" & vbCrLf & "Weekly Management Meeting"
         Me.dbiScheduleWPF1.Items(0).Items(1).TimeBars.Add(tb)
 
         tb = New dbiTimeBarItem(dtStart.AddHours(3), dtStart.AddHours(5))
-        tb.Text = "B.Smith" & Chr(13) & Chr(10) & "rWeekly Production Meeting"
+        tb.Text = "B.Smith" & vbCrLf & "rWeekly Production Meeting"
         Me.dbiScheduleWPF1.Items(0).Items(1).TimeBars.Add(tb)
 
         tb = New dbiTimeBarItem(dtStart.AddHours(6), dtStart.AddHours(9))
-        tb.Text = "L. Whitney" & Chr(13) & Chr(10) & "Weekly Management Meeting"
+        tb.Text = "L. Whitney" & vbCrLf & "Weekly Management Meeting"
         Me.dbiScheduleWPF1.Items(0).Items(1).TimeBars.Add(tb)
 
         tb = New dbiTimeBarItem(dtStart.AddHours(1), dtStart.AddHours(9))
-        tb.Text = "D. Jackson" & Chr(13) & Chr(10) & "Charity Committee Management Meeting"
+        tb.Text = "D. Jackson" & vbCrLf & "Charity Committee Management Meeting"
         Me.dbiScheduleWPF1.Items(0).Items(2).TimeBars.Add(tb)
 
         tb = New dbiTimeBarItem(dtStart.AddHours(2), dtStart.AddHours(4))
-        tb.Text = "S. Thomas" & Chr(13) & Chr(10) & "Weekly Management Meeting"
+        tb.Text = "S. Thomas" & vbCrLf & "Weekly Management Meeting"
         Me.dbiScheduleWPF1.Items(0).Items(4).TimeBars.Add(tb)
 
         tb = New dbiTimeBarItem(dtStart.AddHours(5), dtStart.AddHours(8))
-        tb.Text = "P. Peters" & Chr(13) & Chr(10) & "TQM Planning Session"
+        tb.Text = "P. Peters" & vbCrLf & "TQM Planning Session"
         Me.dbiScheduleWPF1.Items(1).Items(0).TimeBars.Add(tb)
 
         tb = New dbiTimeBarItem(dtStart.AddHours(2), dtStart.AddHours(4))
-        tb.Text = "K. Williams" & Chr(13) & Chr(10) & "RFA Planning Session"
+        tb.Text = "K. Williams" & vbCrLf & "RFA Planning Session"
         Me.dbiScheduleWPF1.Items(1).Items(1).TimeBars.Add(tb)
 
         tb = New dbiTimeBarItem(dtStart.AddHours(1).AddMinutes(30), dtStart.AddHours(3).AddMinutes(30))
-        tb.Text = "G. Johnson" & Chr(13) & Chr(10) & "Delta Planning Meeting"
+        tb.Text = "G. Johnson" & vbCrLf & "Delta Planning Meeting"
         Me.dbiScheduleWPF1.Items(1).Items(3).TimeBars.Add(tb)
 
         tb = New dbiTimeBarItem(dtStart.AddHours(5), dtStart.AddHours(8).AddMinutes(30))
-        tb.Text = "F. Miller" & Chr(13) & Chr(10) & "DK Story Meeting"
+        tb.Text = "F. Miller" & vbCrLf & "DK Story Meeting"
         Me.dbiScheduleWPF1.Items(1).Items(4).TimeBars.Add(tb)
 
         tb = New dbiTimeBarItem(dtStart.AddHours(1).AddMinutes(30), dtStart.AddHours(8).AddMinutes(15))
-        tb.Text = "J. Hansen" & Chr(13) & Chr(10) & "SUPTA Accounting Review Meeting"
+        tb.Text = "J. Hansen" & vbCrLf & "SUPTA Accounting Review Meeting"
         Me.dbiScheduleWPF1.Items(2).Items(0).TimeBars.Add(tb)
 
         tb = New dbiTimeBarItem(dtStart.AddHours(3).AddMinutes(30), dtStart.AddHours(5))
-        tb.Text = "B. Matheson" & Chr(13) & Chr(10) & "Project Virdi Meeting"
+        tb.Text = "B. Matheson" & vbCrLf & "Project Virdi Meeting"
         Me.dbiScheduleWPF1.Items(2).Items(1).TimeBars.Add(tb)
 
         tb = New dbiTimeBarItem(dtStart.AddHours(4), dtStart.AddHours(6))
-        tb.Text = "B. Matheson" & Chr(13) & Chr(10) & "Pit Strategy Review"
+        tb.Text = "B. Matheson" & vbCrLf & "Pit Strategy Review"
         Me.dbiScheduleWPF1.Items(2).Items(2).TimeBars.Add(tb)
 
         tb = New dbiTimeBarItem(dtStart.AddHours(2), dtStart.AddHours(4).AddMinutes(30))
-        tb.Text = "G. Goodson" & Chr(13) & Chr(10) & "Pier Review Meeting"
+        tb.Text = "G. Goodson" & vbCrLf & "Pier Review Meeting"
         Me.dbiScheduleWPF1.Items(2).Items(4).TimeBars.Add(tb)
 
     End Sub
