@@ -59,8 +59,7 @@ Partial Public Class zalvevikNumericUpDown
     Public Shared MaximumValueProperty = DependencyProperty.Register("MaximumValue", GetType(Integer), GetType(zalvevikNumericUpDown), New PropertyMetadata(Integer.MaxValue, AddressOf ControlPropertyChanged))
     Public Shared TimerIntervalProperty = DependencyProperty.Register("TimerInterval", GetType(Integer), GetType(zalvevikNumericUpDown), New PropertyMetadata(300, AddressOf ControlPropertyChanged))
 
-    Public Delegate Sub ValueChangedEventEventHandler(sender As Object, e As EventArgs)
-    Public Event ValueChangedEvent As ValueChangedEventEventHandler
+    Public Event ValueChangedEvent(sender As Object, e As EventArgs)
 
     ''' <summary>
     ''' Shared callback for all five properties; it casts the owner back to the control and turns a
